@@ -280,8 +280,8 @@ Partial Public Class sfServerManager
             Dim strcontrolfile As String = New FileInfo(StrTheDestinationPathFilename).Name
             System.IO.File.AppendAllText(AppPath() & StrFaxID & ".sfc", recipientnumber & vbNewLine & strcontrolfile & vbNewLine)
             LogMessage("Uploading " & StrTheDestinationPathFilename, False)
-            FtpUpload(StrFtpHost, StrFtpUsername, StrFtpPassword, StrTheDestinationPathFilename, "synergyfaxq", "")
-            FtpUpload(StrFtpHost, StrFtpUsername, StrFtpPassword, AppPath() & StrFaxID & ".sfc", "synergyfaxq", "")
+            FTPFile(StrTheDestinationPathFilename, "synergyfaxq", "")
+            FTPFile(AppPath() & StrFaxID & ".sfc", "synergyfaxq", "")
             Try
                 File.Delete(AppPath() & StrFaxID & ".sfc")
             Catch myerror As Exception
@@ -530,8 +530,8 @@ nextstep:
         Dim strcontrolfile As String = New FileInfo(strcombinedtifdoc).Name
         System.IO.File.AppendAllText(AppPath() & StrFaxID & ".sfc", recipientnumber & vbNewLine & strcontrolfile & vbNewLine)
         LogMessage("Uploading " & strcombinedtifdoc, False)
-        FtpUpload(StrFtpHost, StrFtpUsername, StrFtpPassword, strcombinedtifdoc, "synergyfaxq", "")
-        FtpUpload(StrFtpHost, StrFtpUsername, StrFtpPassword, AppPath() & StrFaxID & ".sfc", "synergyfaxq", "")
+        FTPFile(strcombinedtifdoc, "synergyfaxq", "")
+        FTPFile(AppPath() & StrFaxID & ".sfc", "synergyfaxq", "")
         Try
             File.Delete(AppPath() & StrFaxID & ".sfc")
         Catch myerror As Exception
