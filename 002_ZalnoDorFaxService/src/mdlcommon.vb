@@ -322,7 +322,7 @@ Module mdlcommon
     Public Function GetDBHost() As String
         Dim StrHost As String = ""
         Try
-            StrHost = RegValue(Microsoft.Win32.RegistryHive.LocalMachine, "SOFTWARE\SYNERGY\FAXSERVER\", "DBHOST")
+            StrHost = RegValue(Microsoft.Win32.RegistryHive.LocalMachine, RegistryLocalMachineSoftwarePath, "MySQL Hostname")
         Catch ex As Exception
         End Try
         Return StrHost
