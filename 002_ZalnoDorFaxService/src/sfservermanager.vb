@@ -935,7 +935,7 @@ nextstep:
 
                     End Try
                     LogMessage("About to insert the fax record into the database" & My.Application.Info.DirectoryPath & "\" & strreceivedfilename & ".pdf " & strrecfaxnumber & " " & strcsid & " " & strdateandtime & " " & strphoneline, False)
-                    CreateFaxInRecord(My.Application.Info.DirectoryPath & "\" & strreceivedfilename & ".pdf", strrecfaxnumber, strdateandtime, strphoneline, strcsid)
+                    CreateFaxInRecord(My.Application.Info.DirectoryPath & "\" & strreceivedfilename & ".pdf", strrecfaxnumber, strphoneline, strdateandtime, strcsid)
                 End If
             End If
         Next
@@ -1956,6 +1956,9 @@ nextstep:
                 Dim port3state As String = "B"
                 Dim port4state As String = "B"
                 Dim port5state As String = "B"
+                Dim port6state As String = "B"
+                Dim port7state As String = "B"
+                Dim port8state As String = "B"
 
                 If RdrHYLAFAXCOMMANDSQLquery.GetBoolean(0) Then
                     port1state = "R"
@@ -1973,13 +1976,13 @@ nextstep:
                     port5state = "R"
                 End If
                 If RdrHYLAFAXCOMMANDSQLquery.GetBoolean(5) Then
-                    port4state = "R"
+                    port6state = "R"
                 End If
                 If RdrHYLAFAXCOMMANDSQLquery.GetBoolean(6) Then
-                    port4state = "R"
+                    port7state = "R"
                 End If
                 If RdrHYLAFAXCOMMANDSQLquery.GetBoolean(7) Then
-                    port4state = "R"
+                    port8state = "R"
                 End If
                 Dim port1priority As String = "8"
                 Dim port2priority As String = "7"
@@ -2021,19 +2024,19 @@ nextstep:
                         strfaxcommand = strfaxcommand & "/usr/sbin/faxstate -s " & port2state & " ttyS1" & vbNewLine
                         strfaxcommand = strfaxcommand & "/usr/sbin/faxstate -s " & port3state & " ttyS2" & vbNewLine
                         strfaxcommand = strfaxcommand & "/usr/sbin/faxstate -s " & port4state & " ttyS3" & vbNewLine
-                        strfaxcommand = strfaxcommand & "/usr/sbin/faxstate -s " & port1state & " ttyS4" & vbNewLine
-                        strfaxcommand = strfaxcommand & "/usr/sbin/faxstate -s " & port2state & " ttyS5" & vbNewLine
-                        strfaxcommand = strfaxcommand & "/usr/sbin/faxstate -s " & port3state & " ttyS6" & vbNewLine
-                        strfaxcommand = strfaxcommand & "/usr/sbin/faxstate -s " & port4state & " ttyS7" & vbNewLine
+                        strfaxcommand = strfaxcommand & "/usr/sbin/faxstate -s " & port5state & " ttyS4" & vbNewLine
+                        strfaxcommand = strfaxcommand & "/usr/sbin/faxstate -s " & port6state & " ttyS5" & vbNewLine
+                        strfaxcommand = strfaxcommand & "/usr/sbin/faxstate -s " & port7state & " ttyS6" & vbNewLine
+                        strfaxcommand = strfaxcommand & "/usr/sbin/faxstate -s " & port8state & " ttyS7" & vbNewLine
 
                         strfaxcommand = strfaxcommand & "faxconfig -m ttyS0 ModemPriority " & port1priority & vbNewLine
                         strfaxcommand = strfaxcommand & "faxconfig -m ttyS1 ModemPriority " & port2priority & vbNewLine
                         strfaxcommand = strfaxcommand & "faxconfig -m ttyS2 ModemPriority " & port3priority & vbNewLine
                         strfaxcommand = strfaxcommand & "faxconfig -m ttyS3 ModemPriority " & port4priority & vbNewLine
-                        strfaxcommand = strfaxcommand & "faxconfig -m ttyS4 ModemPriority " & port1priority & vbNewLine
-                        strfaxcommand = strfaxcommand & "faxconfig -m ttyS5 ModemPriority " & port2priority & vbNewLine
-                        strfaxcommand = strfaxcommand & "faxconfig -m ttyS6 ModemPriority " & port3priority & vbNewLine
-                        strfaxcommand = strfaxcommand & "faxconfig -m ttyS7 ModemPriority " & port4priority & vbNewLine
+                        strfaxcommand = strfaxcommand & "faxconfig -m ttyS4 ModemPriority " & port5priority & vbNewLine
+                        strfaxcommand = strfaxcommand & "faxconfig -m ttyS5 ModemPriority " & port6priority & vbNewLine
+                        strfaxcommand = strfaxcommand & "faxconfig -m ttyS6 ModemPriority " & port7priority & vbNewLine
+                        strfaxcommand = strfaxcommand & "faxconfig -m ttyS7 ModemPriority " & port8priority & vbNewLine
 
                     Case "1 Port USB"
                         strfaxcommand = strfaxcommand & "echo ModemReadyState:" & port1state & " > /var/spool/hylafax/etc/config.ttyACM0" & vbNewLine
@@ -2131,8 +2134,8 @@ nextstep:
                         strfaxcommand = strfaxcommand & "echo LocalIdentifier:" & strHylafaxDeviceIdentifier & " >> /var/spool/hylafax/etc/config.ttyACM4" & vbNewLine
                         strfaxcommand = strfaxcommand & "cat /bin/config.ttyACM4 >> /var/spool/hylafax/etc/config.ttyACM4" & vbNewLine
 
-                        strfaxcommand = strfaxcommand & "echo ModemReadyState:" & port4state & " > /var/spool/hylafax/etc/config.ttyACM5" & vbNewLine
-                        strfaxcommand = strfaxcommand & "echo ModemPriority:" & port4priority & " >> /var/spool/hylafax/etc/config.ttyACM5" & vbNewLine
+                        strfaxcommand = strfaxcommand & "echo ModemReadyState:" & port6state & " > /var/spool/hylafax/etc/config.ttyACM5" & vbNewLine
+                        strfaxcommand = strfaxcommand & "echo ModemPriority:" & port6priority & " >> /var/spool/hylafax/etc/config.ttyACM5" & vbNewLine
                         strfaxcommand = strfaxcommand & "echo LocalIdentifier:" & strHylafaxDeviceIdentifier & " >> /var/spool/hylafax/etc/config.ttyACM5" & vbNewLine
                         strfaxcommand = strfaxcommand & "cat /bin/config.ttyACM5 >> /var/spool/hylafax/etc/config.ttyACM5" & vbNewLine
                     Case Else
