@@ -42,11 +42,13 @@ Namespace O2S.Components.PDF4NET
         ''' </summary>
         Public Sub SaveToFile(ByVal fileName As String)
             Using document = Pig.PdfDocument.Open(Source), builder As New PdfDocumentBuilder()
+                Dim fonts As New Dictionary(Of Standard14Font, PdfDocumentBuilder.AddedFont)
                 For i As Integer = 0 To Pages.Count - 1
                     Dim page As PdfPageBuilder = builder.AddPage(document, i + 1)
                     For Each line In Pages(i).Canvas.Lines
+                        If Not fonts.ContainsKey(line.Font.Standard14) Then fonts(line.Font.Standard14) = builder.AddStandard14Font(line.Font.Standard14)
                         page.SetTextAndFillColor(line.Color.Red, line.Color.Green, line.Color.Blue)
-                        page.AddText(line.Text, line.Font.Size, New PdfPoint(line.X, Pages(i).Height - line.Y - line.Font.Size), builder.AddStandard14Font(line.Font.Standard14))
+                        page.AddText(line.Text, line.Font.Size, New PdfPoint(line.X, Pages(i).Height - line.Y - line.Font.Size), fonts(line.Font.Standard14))
                     Next
                 Next
                 IO.File.WriteAllBytes(fileName, builder.Build())
