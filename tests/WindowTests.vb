@@ -209,12 +209,15 @@ Namespace Window
         <Fact>
         Public Sub A7_StartAndStopService_RunTheServiceWithMonoService()
             Const Lock As String = "/tmp/zalnodorfaxservice.lock"
+            Dim serviceFolder As String = Path.GetFullPath(Path.GetDirectoryName(GetType(WindowTests).Assembly.Location) & "/../../../../002_ZalnoDorFaxService/src/bin/Debug/net48/")
             Dim window = Open()
             Exec("alter table settings drop column if exists faxenabled")
+            File.Delete(serviceFolder & "lastfaxin.dat")
 
             window.btnservicestart.PerformClick()
             Try
                 Assert.True(Until(Function() Scalar("select count(*) from information_schema.columns where table_name='settings' and column_name='faxenabled'") = 1, 60))
+                Assert.True(File.Exists(serviceFolder & "lastfaxin.dat"))
                 Dim pid As String = File.ReadAllText(Lock).Trim()
                 Assert.True(Directory.Exists("/proc/" & pid))
 

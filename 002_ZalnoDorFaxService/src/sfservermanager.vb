@@ -575,7 +575,7 @@ nextstep:
         End Try
     End Sub
     Private Function AppPath() As String
-        AppPath = AppDomain.CurrentDomain.BaseDirectory
+        AppPath = My.Application.Info.DirectoryPath & "\"
     End Function
     Private Sub UpdateFaxBody(ByVal Int64ID As Int64, ByVal StrTheBody As String)
         Dim strupdate As String = "update faxoutbox set body='" & Master_FilterSpecialDBchars(StrTheBody) & "' where id='" & Int64ID & "'"
