@@ -71,6 +71,19 @@ Namespace Window
         End Sub
 
         <Fact>
+        Public Sub A1_Open_WithNoApplianceHost_StillLoadsThePorts()
+            Exec("alter table firmdetails modify faxappliancehost varchar(255) null")
+            Exec("update firmdetails set faxappliancehost=NULL, faxapplianceportconfiguration='2 Port'")
+            Exec("update hylafaxportcsids set port2='CSID TWO'")
+
+            Dim window = Open()
+
+            Assert.Equal("", window.txthostname.Text)
+            Assert.Equal("CSID TWO", window.txtcsidport2.Text)
+            Assert.True(window.txtcsidport2.Enabled)
+        End Sub
+
+        <Fact>
         Public Sub A1_Open_WithNoStoredLogin_OpensTheDialogAndStoresTheDefaultLogin()
             StoreDatabaseLogin(Nothing)
 
@@ -149,6 +162,32 @@ Namespace Window
 
             Assert.Equal("CHANGED", Scalar("select port1 from hylafaxportcsids"))
             Assert.Empty(Rows("select faxcommand from hylafaxcommandqueue"))
+        End Sub
+
+        <Fact>
+        Public Sub A3_Ok_WithFiveOrSixUsbPorts_ClearsTheOutgoingFlagsOfPortsSevenAndEight()
+            For Each chosen In {"5 Port USB", "6 Port USB"}
+                Exec("update hylafaxoutgoingports set port7=1, port8=1")
+                Dim window = Open()
+                window.cmbfaxapplianceconfiguration.Text = chosen
+
+                window.btnok.PerformClick()
+
+                Assert.Equal(chosen & "|0|0", Scalar("select concat(faxapplianceportconfiguration,'|',port7,'|',port8) from firmdetails, hylafaxoutgoingports"))
+            Next
+        End Sub
+
+        <Fact>
+        Public Sub A3_Ok_WhenTheDatabaseIsDown_ShowsTheErrorAndKeepsTheWindowOpen()
+            Dim window = Open()
+            window.txthostname.Text = "10.3.3.3"
+            MySQLMasterConnectionString = "pooling=false; User=sm; Host=127.0.0.1; Port=1; Database=zalnodor; Password=" & DatabasePassword
+
+            Dim said = Answered(Sub() window.btnok.PerformClick())
+
+            Assert.Contains(said, Function(s) s.Contains("Unable to connect"))
+            Assert.True(window.Visible)
+            Assert.Equal("127.0.0.1", Scalar("select faxappliancehost from firmdetails"))
         End Sub
 
         <Fact>

@@ -93,13 +93,13 @@ Public Class faxappliancesetup
             cn2.Open()
             myreader = cmd2.ExecuteReader
             If myreader.Read Then
-                txthostname.Text = myreader.GetString(0) & ""
+                txthostname.Text = myreader.Item(0) & ""
                 ' On a DropDownList combo, Text only takes when it exactly matches one of the item
                 ' strings. Every Select Case in this form compares against those same strings.
-                cmbfaxapplianceconfiguration.Text = myreader.GetString(1) & ""
+                cmbfaxapplianceconfiguration.Text = myreader.Item(1) & ""
                 ' This keeps the stored string even when the combo did not accept it, so the
                 ' comparison in btnok uses the database value.
-                StrCurrentPortConfig = myreader.GetString(1) & ""
+                StrCurrentPortConfig = myreader.Item(1) & ""
             End If
             myreader.Close()
             cn2.Close()
@@ -144,9 +144,9 @@ Public Class faxappliancesetup
             cn2.Open()
             myreader = cmd2.ExecuteReader
             If myreader.Read Then
-                txthostname.Text = myreader.GetString(0) & ""
-                cmbfaxapplianceconfiguration.Text = myreader.GetString(1) & ""
-                StrCurrentPortConfig = myreader.GetString(1) & ""
+                txthostname.Text = myreader.Item(0) & ""
+                cmbfaxapplianceconfiguration.Text = myreader.Item(1) & ""
+                StrCurrentPortConfig = myreader.Item(1) & ""
             End If
             myreader.Close()
             cn2.Close()
@@ -232,8 +232,8 @@ Public Class faxappliancesetup
 
     ''' <summary>
     ''' The save order is host and layout, then CSIDs, then outgoing ports, then any queued
-    ''' commands. Each step swallows its own MySqlException, so the form closes even when a save
-    ''' fails.
+    ''' commands. When the first step fails, its MySqlException is shown and the form stays open;
+    ''' the later steps swallow their own.
     ''' </summary>
     Private Sub btnok_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnok.Click
         Dim strsql As String
@@ -247,6 +247,8 @@ Public Class faxappliancesetup
             cmd.ExecuteNonQuery()
             cn.Close()
         Catch myerror As MySql.Data.MySqlClient.MySqlException
+            MsgBox(myerror.Message)
+            Exit Sub
         End Try
 
         SavePortCSIDs()
@@ -324,9 +326,9 @@ Public Class faxappliancesetup
             Case "4 Port USB"
                 strsql = "update hylafaxoutgoingports Set senderid='" & Master_FilterSpecialDBchars(txtsenderid.Text) & "',uploaded=0, port1priority = " & NumericUpDown1.Value & ", port2priority = " & NumericUpDown2.Value & ", port3priority = " & NumericUpDown3.Value & ", port4priority = " & NumericUpDown4.Value & ", port1 = " & saveport1 & ", port2 = " & saveport2 & ", port3 = " & saveport3 & ", port4 = " & saveport4 & ", port5 = 0, port6 = 0, port7 = 0, port8 = 0"
             Case "5 Port USB"
-                strsql = "update hylafaxoutgoingports Set senderid='" & Master_FilterSpecialDBchars(txtsenderid.Text) & "',uploaded=0, port1priority = " & NumericUpDown1.Value & ", port2priority = " & NumericUpDown2.Value & ", port3priority = " & NumericUpDown3.Value & ", port4priority = " & NumericUpDown4.Value & ", port5priority = " & NumericUpDown5.Value & ", port6priority = " & NumericUpDown6.Value & ", port7priority = " & NumericUpDown7.Value & ", port8priority = " & NumericUpDown8.Value & ", port1 = " & saveport1 & ", port2 = " & saveport2 & ", port3 = " & saveport3 & ", port4 = " & saveport4 & ", port5 = " & saveport5 & ", port6 = 0"
+                strsql = "update hylafaxoutgoingports Set senderid='" & Master_FilterSpecialDBchars(txtsenderid.Text) & "',uploaded=0, port1priority = " & NumericUpDown1.Value & ", port2priority = " & NumericUpDown2.Value & ", port3priority = " & NumericUpDown3.Value & ", port4priority = " & NumericUpDown4.Value & ", port5priority = " & NumericUpDown5.Value & ", port6priority = " & NumericUpDown6.Value & ", port7priority = " & NumericUpDown7.Value & ", port8priority = " & NumericUpDown8.Value & ", port1 = " & saveport1 & ", port2 = " & saveport2 & ", port3 = " & saveport3 & ", port4 = " & saveport4 & ", port5 = " & saveport5 & ", port6 = 0, port7 = 0, port8 = 0"
             Case "6 Port USB"
-                strsql = "update hylafaxoutgoingports Set senderid='" & Master_FilterSpecialDBchars(txtsenderid.Text) & "',uploaded=0, port1priority = " & NumericUpDown1.Value & ", port2priority = " & NumericUpDown2.Value & ", port3priority = " & NumericUpDown3.Value & ", port4priority = " & NumericUpDown4.Value & ", port5priority = " & NumericUpDown5.Value & ", port6priority = " & NumericUpDown6.Value & ", port7priority = " & NumericUpDown7.Value & ", port8priority = " & NumericUpDown8.Value & ", port1 = " & saveport1 & ", port2 = " & saveport2 & ", port3 = " & saveport3 & ", port4 = " & saveport4 & ", port5 = " & saveport5 & ", port6 = " & saveport6 & ""
+                strsql = "update hylafaxoutgoingports Set senderid='" & Master_FilterSpecialDBchars(txtsenderid.Text) & "',uploaded=0, port1priority = " & NumericUpDown1.Value & ", port2priority = " & NumericUpDown2.Value & ", port3priority = " & NumericUpDown3.Value & ", port4priority = " & NumericUpDown4.Value & ", port5priority = " & NumericUpDown5.Value & ", port6priority = " & NumericUpDown6.Value & ", port7priority = " & NumericUpDown7.Value & ", port8priority = " & NumericUpDown8.Value & ", port1 = " & saveport1 & ", port2 = " & saveport2 & ", port3 = " & saveport3 & ", port4 = " & saveport4 & ", port5 = " & saveport5 & ", port6 = " & saveport6 & ", port7 = 0, port8 = 0"
         End Select
         Dim cn As New MySql.Data.MySqlClient.MySqlConnection(MySQLMasterConnectionString)
         Dim cmd As New MySql.Data.MySqlClient.MySqlCommand(strsql, cn)
@@ -473,10 +475,10 @@ Public Class faxappliancesetup
 
 
         Try
-            ' When the move fails, the temporary file is deleted and nothing is reported to the
-            ' user.
+            ' When the move fails, the temporary file is deleted and the error is shown.
             File.Move(filename, driveslist.Text & "\ifcfg-eth0")
         Catch ex As Exception
+            MsgBox(ex.Message)
             Try
                 File.Delete(filename)
             Catch ex2 As Exception
