@@ -95,6 +95,28 @@ Namespace Service
         End Sub
 
         <Fact>
+        Public Sub S1_Start_WithNoApplianceHost_StillLoadsTheSettingsAndEnablesFax()
+            Exec("alter table firmdetails modify faxappliancehost varchar(255) null")
+            Exec("update firmdetails set faxappliancehost=NULL")
+            Exec("alter table settings drop column if exists faxenabled")
+
+            Start()
+
+            Assert.Equal("", StrFtpHost)
+            Assert.Equal(DataFolder.TrimEnd("/"c) & "\", StrSynergyDataDirectory)
+            Assert.Equal(1, CInt(Scalar("select faxenabled from settings where id=1")))
+        End Sub
+
+        <Fact>
+        Public Sub S1_RegistryDeleteHelpers_DeleteInTheHiveTheyAreGiven()
+            Const Key As String = "SOFTWARE\ZalnoDorFaxTests"
+            WriteToRegistry(Microsoft.Win32.RegistryHive.LocalMachine, Key, "Value", "1")
+
+            Assert.True(DeleteRegistryTree(Microsoft.Win32.RegistryHive.LocalMachine, Key))
+            Assert.Null(Microsoft.Win32.Registry.LocalMachine.OpenSubKey(Key))
+        End Sub
+
+        <Fact>
         Public Sub S2_OutgoingQueue_SubmitsTheFaxAndUploadsThePortSettings()
             Dim pdf As String = DataFolder & "letter.pdf"
             MakePdf(pdf, 2)
@@ -117,6 +139,20 @@ Namespace Service
             Assert.True(File.Exists(ApplianceQueue & New FileInfo(body).Name))
             Assert.Contains("/usr/sbin/faxstate -s R ttyS0", QueuedText("*.cmd"))
             Assert.Equal(1, CInt(Scalar("select uploaded from hylafaxoutgoingports")))
+        End Sub
+
+        <Fact>
+        Public Sub S2_OutgoingQueue_RowsWithoutTheirDocument_GetNoJobId()
+            Dim pdf As String = DataFolder & "letter.pdf"
+            MakePdf(pdf, 1)
+            Exec("insert into faxoutbox (id, multibodies, recipientnumber) values (5, @p0, '5551234'), (6, NULL, '5551235'), (7, @p1, '5551236')", pdf, DataFolder & "missing.pdf")
+            Start()
+
+            Elapse("tmrCheckOutgoingQueue")
+
+            Assert.NotEqual("", Scalar("select faxjobid from faxoutbox where id=5"))
+            Assert.Equal({"", ""}, Rows("select faxjobid from faxoutbox where id in (6, 7) order by id"))
+            Assert.DoesNotContain("Submitted to Fax Server", Rows("select status from faxoutbox where id in (6, 7)"))
         End Sub
 
         <Fact>
@@ -160,6 +196,21 @@ Namespace Service
             Assert.Contains(" FROM: 5550001 Firm TO: 5559999 Bob Page: 2 Of 2", PdfText(Outbox & "{job1.pdf"))
             Assert.True(File.Exists(DataFolder & "case/" & Format(Now, "yyyy-MM-dd") & "-FAX-OUT-Letter.pdf"))
             Assert.Equal("F-7|B-ALICE|LAW|B1|SUB|1.50|2.00|3.00", Scalar("select concat_ws('|',filenumber,billinguserid,responsiblelawyer,billingcode,subbillingcode,rate,qty,charge) from transactions"))
+        End Sub
+
+        <Fact>
+        Public Sub S3_StatusPoll_MatterWithNoResponsibleLawyer_StillPostsTheTransaction()
+            AddSentFax("{job8", "", 0)
+            Exec("alter table matters modify responsiblelawyer varchar(50) null")
+            Exec("insert into matters (matter_id, filenumber, responsiblelawyer, subbillingcode) values (7, 'F-7', NULL, 'SUB')")
+            Exec("insert into transactiontypes (autoposttype, description, rate, type, billingcode, subbillingcode) values (9, 'Fax', 1.50, 'FX', 'B1', 'SUB')")
+            Drop("{job8.jobid", "18")
+            Drop("q18.done", "")
+            Start()
+
+            Elapse("tmrcheckoutgoingstatus")
+
+            Assert.Equal("F-7||3.00", Scalar("select concat_ws('|',filenumber,responsiblelawyer,charge) from transactions"))
         End Sub
 
         <Fact>
@@ -229,6 +280,18 @@ Namespace Service
             Assert.Contains("To: alice@localhost", mail)
             Assert.Contains("{job3.pdf", mail)
             Assert.Equal(1, CInt(Scalar("select sentnotification from faxoutbox")))
+        End Sub
+
+        <Fact>
+        Public Sub S4_SentNotification_UserWithNoAddress_GetsNoMailMeantForAnother()
+            AddSentFax("{job9", "29", 1)
+            Exec("insert into faxoutbox (faxjobid, hylafaxjobid, datetime, sent, userid, recipientnumber, caseid, filenumber) values ('{job10', '30', now() + interval 1 minute, 1, 'carol', '5557777', 7, 'F-9')")
+            Start()
+
+            Elapse("tmrsentnotifications")
+
+            Assert.DoesNotContain("Matter F-9", Assert.Single(Mails()))
+            Assert.Equal({"1", "1"}, Rows("select sentnotification from faxoutbox"))
         End Sub
 
         <Fact>

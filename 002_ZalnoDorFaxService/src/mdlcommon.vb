@@ -115,8 +115,8 @@ Module mdlcommon
     ''' </summary>
     Private Sub loopdirectories(ByVal strPath As String)
         Dim MyDirInfo As IO.DirectoryInfo = New IO.DirectoryInfo(strPath & "\")
-        ' BolSubDirectories is module-level. Once a Yes answer sets it, it stays True for later
-        ' calls in the same process.
+        ' BolSubDirectories is module-level. ArgRename sets it from the user's answer before each
+        ' run.
         If BolSubDirectories Then
             For Each dirInfo In MyDirInfo.GetDirectories
                 loopdirectories(strPath & "\" & dirInfo.Name)
@@ -131,6 +131,7 @@ Module mdlcommon
     Private Sub ArgRename(ByVal StrTheArgumentName As String)
         If StrTheArgumentName <> "" Then
             If IO.Directory.Exists(StrTheArgumentName) Then
+                BolSubDirectories = False
                 If MsgBox("Would you like to RENAME all files in" & vbCrLf & "ALL SUB directories of this folder too?", MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                     BolSubDirectories = True
                 End If
@@ -154,7 +155,7 @@ Module mdlcommon
             Dim BolStartsWithOldFormatDate As Boolean = FilenameIsDated(StrTheFilename)
             Dim DateCreated As DateTime = FInfo.CreationTime
             Dim DateModified As DateTime = FInfo.LastWriteTime
-            Dim StrRootname As String = Replace(StrTheFilename, FInfo.Extension, "")
+            Dim StrRootname As String = StrTheFilename.Substring(0, StrTheFilename.Length - FInfo.Extension.Length)
             Dim StrNewDate As String = Format(DateModified, "yyyy-MM-dd")
             Dim StrExtension As String = FInfo.Extension
             If BolStartsWithOldFormatDate Then
@@ -168,7 +169,8 @@ Module mdlcommon
                 ' example, root 12345678_Memo gives Memo and the name 1234-56-78 Memo.doc. Roots
                 ' of nine characters or fewer are kept whole.
                 If StrRootname.Length > 9 Then
-                    StrTargetFullFilePathName = FInfo.DirectoryName & "\" & StrNewDate & " " & StrRootname.Substring(9) & StrExtension
+                    StrRootname = StrRootname.Substring(9)
+                    StrTargetFullFilePathName = FInfo.DirectoryName & "\" & StrNewDate & " " & StrRootname & StrExtension
                 Else
                     StrTargetFullFilePathName = FInfo.DirectoryName & "\" & StrNewDate & " " & StrRootname & StrExtension
                 End If
@@ -283,7 +285,7 @@ Module mdlcommon
 
     Public Function DeleteRegistryKey(ByVal Hive As Microsoft.Win32.RegistryHive, ByVal Key As String) As Boolean
         Try
-            My.Computer.Registry.CurrentUser.DeleteSubKey(Key)
+            Microsoft.Win32.RegistryKey.OpenBaseKey(Hive, Microsoft.Win32.RegistryView.Default).DeleteSubKey(Key)
             Return True
         Catch ex As Exception
             ShowMsg(ex.Message)
@@ -293,7 +295,7 @@ Module mdlcommon
 
     Public Function DeleteRegistryTree(ByVal Hive As Microsoft.Win32.RegistryHive, ByVal Key As String) As Boolean
         Try
-            My.Computer.Registry.CurrentUser.DeleteSubKeyTree(Key)
+            Microsoft.Win32.RegistryKey.OpenBaseKey(Hive, Microsoft.Win32.RegistryView.Default).DeleteSubKeyTree(Key)
             Return True
         Catch ex As Exception
             ShowMsg(ex.Message)
@@ -303,7 +305,7 @@ Module mdlcommon
 
     Public Function DeleteRegistryValue(ByVal Hive As Microsoft.Win32.RegistryHive, ByVal Key As String) As Boolean
         Try
-            My.Computer.Registry.CurrentUser.DeleteValue(Key)
+            Microsoft.Win32.RegistryKey.OpenBaseKey(Hive, Microsoft.Win32.RegistryView.Default).DeleteValue(Key)
             Return True
         Catch ex As Exception
             ShowMsg(ex.Message)
@@ -342,7 +344,7 @@ Module mdlcommon
                 IntDocDateFormat = DR.GetInt32(0)
                 serverbasedemailnotifications = DR.GetInt32(1)
                 sendattachmentwithnotifications = DR.GetInt32(2)
-                StrFtpHost = DR.GetString(3) & ""
+                StrFtpHost = DR.Item(3) & ""
             End While
             DR.Close()
             MyConnection.Close()
@@ -382,7 +384,7 @@ Module mdlcommon
         MyConnection.Open()
         Dim DR As MySqlDataReader = MyCommand.ExecuteReader
         If DR.Read Then
-            MatterFilenumber = DR.GetString(0)
+            MatterFilenumber = DR.Item(0) & ""
         End If
         If Not DR Is Nothing Then
             DR.Close()
@@ -465,7 +467,7 @@ Module mdlcommon
         MyConnection.Open()
         Dim DR As MySqlDataReader = MyCommand.ExecuteReader
         If DR.Read Then
-            MatterResponsibleLawyer = DR.GetString(0)
+            MatterResponsibleLawyer = DR.Item(0) & ""
         End If
         If Not DR Is Nothing Then
             DR.Close()
@@ -590,7 +592,7 @@ Module mdlcommon
             MyConnection.Open()
             MyCommand.ExecuteNonQuery()
         Catch ex As Exception
-            MsgBox(ex.Message)
+            LogMessage(ex.Message)
         End Try
         If Not MyCommand Is Nothing Then
             MyCommand = Nothing
@@ -735,7 +737,8 @@ Module mdlcommon
         If StrRemoteDirectory <> "" Then
             bolsuccess = ftp.ChangeRemoteDir(StrRemoteDirectory)
             If Not bolsuccess Then
-                MsgBox(ftp.LastErrorText)
+                LogMessage(ftp.LastErrorText)
+                ftp.Disconnect()
                 Exit Sub
             End If
         End If
@@ -754,6 +757,7 @@ Module mdlcommon
         If Not bolsuccess Then
             LogMessage("Error uploading file")
             LogMessage(ftp.LastErrorText)
+            ftp.Disconnect()
             Exit Sub
         End If
         ftp.Disconnect()

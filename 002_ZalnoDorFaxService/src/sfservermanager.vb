@@ -96,6 +96,7 @@ Partial Public Class sfServerManager
                     LogMessage("submitting job to sendfax routine", False)
                     StrFaxID = SendTheFax(RdrSelect.GetString(0), RdrSelect.GetString(1), RdrSelect.GetString(2))
                 Catch
+                    StrFaxID = ""
                 End Try
                 If StrFaxID <> "" Then
                     LogMessage("User Submitted Jobid=" & StrFaxID, False)
@@ -129,8 +130,9 @@ Partial Public Class sfServerManager
             Do While RdrSelect.Read
                 Try
                     LogMessage("submitting job to sendfax routine", False)
-                    StrFaxID = SendTheFax(RdrSelect.GetString(0), RdrSelect.GetString(1), RdrSelect.GetString(2))
+                    StrFaxID = SendTheFaxOld(RdrSelect.GetString(0), RdrSelect.GetString(1), RdrSelect.GetString(2), RdrSelect.GetString(3), RdrSelect.GetString(4), RdrSelect.GetString(5), RdrSelect.GetInt64(6), RdrSelect.GetString(7), RdrSelect.GetString(8), RdrSelect.GetString(9), RdrSelect.GetString(10), RdrSelect.GetString(16), RdrSelect.GetString(17), RdrSelect.GetString(18))
                 Catch
+                    StrFaxID = ""
                 End Try
                 If StrFaxID <> "" Then
                     LogMessage("User Submitted Jobid=" & StrFaxID, False)
@@ -289,6 +291,7 @@ Partial Public Class sfServerManager
             End Try
             UpdateFaxRecordStatus(id, "Uploaded to Fax Server")
         Else
+            SendTheFax = ""
             LogMessage("Unable to Send Document " & StrTheDestinationPathFilename, False)
         End If
     End Function
@@ -648,7 +651,8 @@ nextstep:
         End If
         success = ftp.ChangeRemoteDir("synergyfaxq")
         If (success <> True) Then
-            MsgBox(ftp.LastErrorText)
+            LogMessage(ftp.LastErrorText, False)
+            ftp.Disconnect()
             Exit Sub
         End If
         Dim i As Integer
@@ -686,6 +690,7 @@ nextstep:
 
             If (success <> True) Then
                 LogMessage(ftp.LastErrorText, False)
+                ftp.Disconnect()
                 Exit Sub
             End If
             LogMessage("Successfully downloaded file " & strfilename, False)
@@ -728,6 +733,7 @@ nextstep:
             success = ftp.GetFile(strfilename, strlocalpath)
             If (success <> True) Then
                 LogMessage(ftp.LastErrorText, False)
+                ftp.Disconnect()
                 Exit Sub
             End If
             LogMessage("Successfully downloaded file " & strfilename, False)
@@ -838,6 +844,7 @@ nextstep:
             success = ftp.GetFile(strfilename, strlocalpath)
             If (success <> True) Then
                 LogMessage(ftp.LastErrorText, False)
+                ftp.Disconnect()
                 Exit Sub
             Else
                 success = ftp.DeleteRemoteFile(strfilename)
@@ -886,6 +893,7 @@ nextstep:
                 success = ftp.GetFile(strfilename, strlocalpath)
                 If (success <> True) Then
                     LogMessage(ftp.LastErrorText, False)
+                    ftp.Disconnect()
                     Exit Sub
                 Else
                     success = ftp.DeleteRemoteFile(strfilename)
@@ -1166,9 +1174,12 @@ nextstep:
         Dim cnMain As New MySqlConnection(MySQLMasterConnectionString)
         Dim cmdinsert As New MySqlCommand(strinsert, cnMain)
         cmdinsert.CommandTimeout = 300
-        cnMain.Open()
-        cmdinsert.ExecuteNonQuery()
-        cnMain.Close()
+        Try
+            cnMain.Open()
+            cmdinsert.ExecuteNonQuery()
+        Finally
+            cnMain.Close()
+        End Try
         LogMessage("Done Inserting the Incomming Fax Record", False)
     End Sub
 
@@ -1386,9 +1397,10 @@ nextstep:
             MsgBox(MyMailman.LastErrorText)
             MyMailman.CloseSmtpConnection()
         End Try
-        SendEMail = True
+        SendEMail = success
     End Function
     Private Sub GetUserEmailDetails(ByVal StrTheUserID As String)
+        StrUserEmailAddress = ""
         Dim strselect As String = "select emailaddress from users where username=@username"
         Dim cnMain As New MySqlConnection(MySQLMasterConnectionString)
         Dim cmdselect As New MySqlCommand(strselect, cnMain)
