@@ -45,8 +45,6 @@ Public Class faxappliancesetup
             WriteToRegistry(RegistryHive.LocalMachine, RegistryLocalMachineSoftwarePath, "MySQL Username", StrEncryptedUsername)
         End If
 
-        MySQLPassword = RegValue(RegistryHive.LocalMachine, RegistryLocalMachineSoftwarePath, "MySQL Password", "")
-
         StrEncryptedPassword = RegValue(RegistryHive.LocalMachine, RegistryLocalMachineSoftwarePath, "MySQL Password", "")
         MySQLPassword = encryption.base64Decode(StrEncryptedPassword)
 
@@ -81,17 +79,17 @@ Public Class faxappliancesetup
             driveslist.Items.Add(letter_)
         Next
 
-        Dim strsql2 As String
+        Dim strsql As String
         ' Only the first row of firmdetails is read. The update in btnok has no WHERE clause and
         ' writes every row.
-        strsql2 = "select faxappliancehost,faxapplianceportconfiguration from firmdetails"
-        Dim cn2 As New MySql.Data.MySqlClient.MySqlConnection(MySQLMasterConnectionString)
-        Dim cmd2 As New MySql.Data.MySqlClient.MySqlCommand(strsql2, cn2)
+        strsql = "select faxappliancehost,faxapplianceportconfiguration from firmdetails"
+        Dim cn As New MySql.Data.MySqlClient.MySqlConnection(MySQLMasterConnectionString)
+        Dim cmd As New MySql.Data.MySqlClient.MySqlCommand(strsql, cn)
         Dim myreader As MySql.Data.MySqlClient.MySqlDataReader
 
         Try
-            cn2.Open()
-            myreader = cmd2.ExecuteReader
+            cn.Open()
+            myreader = cmd.ExecuteReader
             If myreader.Read Then
                 txthostname.Text = myreader.Item(0) & ""
                 ' On a DropDownList combo, Text only takes when it exactly matches one of the item
@@ -102,7 +100,7 @@ Public Class faxappliancesetup
                 StrCurrentPortConfig = myreader.Item(1) & ""
             End If
             myreader.Close()
-            cn2.Close()
+            cn.Close()
         Catch myerror As MySql.Data.MySqlClient.MySqlException
         End Try
 
@@ -134,22 +132,22 @@ Public Class faxappliancesetup
             driveslist.Items.Add(letter_)
         Next
 
-        Dim strsql2 As String
-        strsql2 = "select faxappliancehost,faxapplianceportconfiguration from firmdetails"
-        Dim cn2 As New MySql.Data.MySqlClient.MySqlConnection(MySQLMasterConnectionString)
-        Dim cmd2 As New MySql.Data.MySqlClient.MySqlCommand(strsql2, cn2)
+        Dim strsql As String
+        strsql = "select faxappliancehost,faxapplianceportconfiguration from firmdetails"
+        Dim cn As New MySql.Data.MySqlClient.MySqlConnection(MySQLMasterConnectionString)
+        Dim cmd As New MySql.Data.MySqlClient.MySqlCommand(strsql, cn)
         Dim myreader As MySql.Data.MySqlClient.MySqlDataReader
 
         Try
-            cn2.Open()
-            myreader = cmd2.ExecuteReader
+            cn.Open()
+            myreader = cmd.ExecuteReader
             If myreader.Read Then
                 txthostname.Text = myreader.Item(0) & ""
                 cmbfaxapplianceconfiguration.Text = myreader.Item(1) & ""
                 StrCurrentPortConfig = myreader.Item(1) & ""
             End If
             myreader.Close()
-            cn2.Close()
+            cn.Close()
         Catch myerror As MySql.Data.MySqlClient.MySqlException
         End Try
 
@@ -743,13 +741,13 @@ Public Class faxappliancesetup
     Private Sub btnservicestart_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnservicestart.Click
         ' The service name is wrapped in quote characters, Chr(34), because it contains spaces.
         ' Shell returns without waiting for net to finish, and the outcome is not checked.
-        Shell("net start " & Chr(34) & "ZalnoDor Fax Service" & Chr(34) & "", AppWinStyle.NormalFocus)
+        Shell("net start " & Chr(34) & "ZalnoDor Fax Service" & Chr(34), AppWinStyle.NormalFocus)
     End Sub
 
     Private Sub btnservicestop_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnservicestop.Click
         ' This uses the same quoting as the start button. Stop the service before changing the
         ' host and start it again afterwards, as Label21 tells the user.
-        Shell("net stop " & Chr(34) & "ZalnoDor Fax Service" & Chr(34) & "", AppWinStyle.NormalFocus)
+        Shell("net stop " & Chr(34) & "ZalnoDor Fax Service" & Chr(34), AppWinStyle.NormalFocus)
     End Sub
 
 End Class

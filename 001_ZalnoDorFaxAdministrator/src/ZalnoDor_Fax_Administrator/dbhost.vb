@@ -1,6 +1,6 @@
 Namespace ZalnoDor_Fax_Administrator
 Public Class dbhost
-    Private Sub btncancel_Click(sender As Object, e As EventArgs) Handles btncancel.Click, btncancel.Click
+    Private Sub btncancel_Click(sender As Object, e As EventArgs) Handles btncancel.Click
         Me.Close()
     End Sub
 
