@@ -603,13 +603,13 @@ Module mdlcommon
         End If
     End Sub
 
-    Public Function GetUserBillingID(ByVal StrUsername) As String
+    Public Function GetUserBillingID(ByVal StrUsername As String) As String
         GetUserBillingID = ""
         Dim MyQuery As String
         MyQuery = "select billinguserid from users where username=@username"
         Dim MyConnection As New MySqlConnection(MySQLMasterConnectionString)
         Dim MyCommand As New MySqlCommand(MyQuery, MyConnection)
-        MyCommand.Parameters.AddWithValue("@username", CStr(StrUsername))
+        MyCommand.Parameters.AddWithValue("@username", StrUsername)
         Dim DR As MySqlDataReader
         Try
             MyConnection.Open()

@@ -40,7 +40,7 @@ Partial Public Class sfServerManager
 
     Protected Overrides Sub OnStart(ByVal args() As String)
         If File.Exists(AppPath() & "test.dat") Then
-            MDLCOMMON.BolTEst = True
+            mdlcommon.BolTest = True
         End If
         MySQLHostname = RegValue(Microsoft.Win32.RegistryHive.LocalMachine, RegistryLocalMachineSoftwarePath, "MySQL Hostname", "")
         If MySQLHostname Is Nothing Then
@@ -59,7 +59,6 @@ Partial Public Class sfServerManager
             StrEncryptedUsername = base64Encode(MySQLUsername)
             WriteToRegistry(Microsoft.Win32.RegistryHive.LocalMachine, RegistryLocalMachineSoftwarePath, "MySQL Username", StrEncryptedUsername)
         End If
-        MySQLPassword = RegValue(Microsoft.Win32.RegistryHive.LocalMachine, RegistryLocalMachineSoftwarePath, "MySQL Password", "")
         StrEncryptedPassword = RegValue(Microsoft.Win32.RegistryHive.LocalMachine, RegistryLocalMachineSoftwarePath, "MySQL Password", "")
         MySQLPassword = base64Decode(StrEncryptedPassword)
         If MySQLPassword Is Nothing Then
@@ -67,7 +66,7 @@ Partial Public Class sfServerManager
             StrEncryptedPassword = base64Encode(MySQLPassword)
             WriteToRegistry(Microsoft.Win32.RegistryHive.LocalMachine, RegistryLocalMachineSoftwarePath, "MySQL Password", StrEncryptedPassword)
         End If
-        MySQLMasterConnectionString = "pooling=false; User=" & MySQLUsername & "; Host=" & MySQLHostname & "; Port=" & MySQLPort & "; Database=zalnodor; Password=" & ((MySQLPassword))
+        MySQLMasterConnectionString = "pooling=false; User=" & MySQLUsername & "; Host=" & MySQLHostname & "; Port=" & MySQLPort & "; Database=zalnodor; Password=" & MySQLPassword
         GetDBSettings()
         GetSynergyDataDirectorySettings()
         StrFaxDocPath = mdlcommon.StrSynergyDataDirectory & "Fax\FaxInbox\"
@@ -348,7 +347,7 @@ Partial Public Class sfServerManager
             LogMessage("Processing Fax Document # " & MyLoop & "  " & strarraysourcedocument(MyLoop), False)
             strtype = ""
             If strarraysourcedocument(MyLoop).Length >= 4 Then
-                If Microsoft.VisualBasic.Right((strarraysourcedocument(MyLoop)), 3).ToLower = "pdf" Then strtype = "pdf"
+                If Microsoft.VisualBasic.Right(strarraysourcedocument(MyLoop), 3).ToLower = "pdf" Then strtype = "pdf"
             End If
             Try
                 If strtype = "pdf" Then
@@ -451,7 +450,6 @@ nextstep:
         Next MyLoop
 
         'combine all files in MySourceFiles Array into one combined pdf
-        strtext = ""
         strtext = getGUID()
 
         strtext1 = strtext.Substring(25, 13)
@@ -468,10 +466,9 @@ nextstep:
         'merge or copy to faxdirectory as new faxpdf
         If MyLoopUB > 1 Then
             'combine
-            Dim oPDFFile = New O2S.Components.PDF4NET.PDFFile.PDFFile
             Try
                 LogMessage("Merging Documents as one into the FaxOutbox Directory " & strbody, False)
-                PDF4NET.PDFFile.PDFFile.MergeFiles(strbody, (mysourcefiles))
+                PDF4NET.PDFFile.PDFFile.MergeFiles(strbody, mysourcefiles)
                 LogMessage("Updating the Fax Body in the db id=" & id & " with " & strbody, False)
                 UpdateFaxBody(id, strbody)
 
@@ -487,10 +484,7 @@ nextstep:
         End If
         'delete temp directory and its contents
         LogMessage("Deleting Temp Directory", False)
-        Dim TempDirFilename As String = ""
-
-        TempDirFilename = ""
-        TempDirFilename = Dir(TempPathDirectory & "\*.*")
+        Dim TempDirFilename As String = Dir(TempPathDirectory & "\*.*")
         Do While TempDirFilename <> ""
             Try
                 File.Delete(TempPathDirectory & "\" & TempDirFilename)
@@ -627,15 +621,15 @@ nextstep:
         'This is the TCP port for the control connection.  It should be set to 21
         'for FTP servers on the IANA well-known port for FTP servers.
         ftp.Port = StrFtpPort
-        If File.Exists((AppPath() & "passive=false")) Then
+        If File.Exists(AppPath() & "passive=false") Then
             ftp.Passive = False
         Else
             ftp.Passive = True
         End If
-        If File.Exists((AppPath() & "passiveusehostaddr=true")) Then
+        If File.Exists(AppPath() & "passiveusehostaddr=true") Then
             ftp.PassiveUseHostAddr = True
         End If
-        If File.Exists((AppPath() & "useepsv=true")) Then
+        If File.Exists(AppPath() & "useepsv=true") Then
             ftp.UseEpsv = True
         End If
         Try
@@ -770,17 +764,17 @@ nextstep:
                             Dim strcommand As String
 
                             astrcommand = Strings.Split(strTheLine, ":")
-                            strcommand = CStr(astrcommand(0))
+                            strcommand = astrcommand(0)
 
                             Select Case strcommand
                                 Case "state"
-                                    strstatusnumber = CStr(astrcommand(1))
+                                    strstatusnumber = astrcommand(1)
                                 Case "npages"
-                                    strpages = CStr(astrcommand(1))
+                                    strpages = astrcommand(1)
                                 Case "totpages"
-                                    strtotpages = CStr(astrcommand(1))
+                                    strtotpages = astrcommand(1)
                                 Case "status"
-                                    strstatusword = CStr(astrcommand(1))
+                                    strstatusword = astrcommand(1)
                             End Select
                         End If
                     Catch ex As Exception
@@ -973,11 +967,11 @@ nextstep:
                         Dim strcommand As String
 
                         astrcommand = Strings.Split(strTheLine, ":")
-                        strcommand = CStr(astrcommand(0))
+                        strcommand = astrcommand(0)
                         Select Case strcommand
 
                             Case "status"
-                                status = CStr(astrcommand(1))
+                                status = astrcommand(1)
 
 
                         End Select
@@ -1225,9 +1219,9 @@ nextstep:
                     End If
                 Else
                     If (rdrSelect.GetString(8) & "") = "" Then
-                        strdocname = rdrSelect.GetString(9).ToString
+                        strdocname = rdrSelect.GetString(9)
                     Else
-                        strdocname = rdrSelect.GetString(8).ToString
+                        strdocname = rdrSelect.GetString(8)
                     End If
                 End If
                 GetUserEmailDetails(rdrSelect.GetString(5))
@@ -1438,12 +1432,12 @@ nextstep:
                 StrSmtpServersmtpserver = rdrSelect.GetString(1) & ""
                 StrSmtpServersmtpemailaddress = rdrSelect.GetString(2) & ""
                 StrSmtpServersmtpemailpassword = rdrSelect.GetString(3) & ""
-                IntSmtpServersmtpport = rdrSelect.GetInt32(4).ToString & ""
+                IntSmtpServersmtpport = rdrSelect.GetInt32(4)
                 StrSmtpServersmtpauthmethod = rdrSelect.GetString(5) & ""
                 StrSmtpServerpopserver = rdrSelect.GetString(6) & ""
                 StrSmtpServerpopaddress = rdrSelect.GetString(7) & ""
                 StrSmtpServerpoppassword = rdrSelect.GetString(8) & ""
-                IntSmtpServerpopport = rdrSelect.GetInt32(9).ToString & ""
+                IntSmtpServerpopport = rdrSelect.GetInt32(9)
                 If rdrSelect.GetInt16(10) = 0 Then
                     IntSmtpServerpopbeforesmtprequired = 0
                 Else
@@ -1482,9 +1476,9 @@ nextstep:
                     End If
                 Else
                     If (rdrSelect.GetString(7) & "") = "" Then
-                        strdocname = rdrSelect.GetString(8).ToString
+                        strdocname = rdrSelect.GetString(8)
                     Else
-                        strdocname = rdrSelect.GetString(7).ToString
+                        strdocname = rdrSelect.GetString(7)
                     End If
                 End If
                 GetUserEmailDetails(rdrSelect.GetString(5))
@@ -1861,7 +1855,7 @@ nextstep:
                 Dim XStartPos As Integer = (pageWidth / 8.5) * LeftMargin
                 Dim yStartpos As Integer = (pageHeight / 11) * topMargin
 
-                Dim MyPrintText As String = Val(PageNumber).ToString
+                Dim MyPrintText As String = PageNumber.ToString
                 'header/title bar
 
                 Dim MyPrintTextTwo As String = "Successfully Sent: " & StrTheBanner & " Page: " & MyPrintText & " Of " & doc.Pages.Count.ToString
@@ -1996,17 +1990,11 @@ nextstep:
                 If RdrHYLAFAXCOMMANDSQLquery.GetBoolean(7) Then
                     port8state = "R"
                 End If
-                Dim port1priority As String = "8"
-                Dim port2priority As String = "7"
-                Dim port3priority As String = "6"
-                Dim port4priority As String = "5"
-                Dim port5priority As String = "4"
-
-                port1priority = RdrHYLAFAXCOMMANDSQLquery.GetInt32(8).ToString
-                port2priority = RdrHYLAFAXCOMMANDSQLquery.GetInt32(9).ToString
-                port3priority = RdrHYLAFAXCOMMANDSQLquery.GetInt32(10).ToString
-                port4priority = RdrHYLAFAXCOMMANDSQLquery.GetInt32(11).ToString
-                port5priority = RdrHYLAFAXCOMMANDSQLquery.GetInt32(12).ToString
+                Dim port1priority As String = RdrHYLAFAXCOMMANDSQLquery.GetInt32(8).ToString
+                Dim port2priority As String = RdrHYLAFAXCOMMANDSQLquery.GetInt32(9).ToString
+                Dim port3priority As String = RdrHYLAFAXCOMMANDSQLquery.GetInt32(10).ToString
+                Dim port4priority As String = RdrHYLAFAXCOMMANDSQLquery.GetInt32(11).ToString
+                Dim port5priority As String = RdrHYLAFAXCOMMANDSQLquery.GetInt32(12).ToString
                 Dim port6priority As String = RdrHYLAFAXCOMMANDSQLquery.GetInt32(13).ToString
                 Dim port7priority As String = RdrHYLAFAXCOMMANDSQLquery.GetInt32(14).ToString
                 Dim port8priority As String = RdrHYLAFAXCOMMANDSQLquery.GetInt32(15).ToString
