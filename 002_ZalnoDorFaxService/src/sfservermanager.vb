@@ -903,7 +903,7 @@ nextstep:
                     LogMessage("About to Read the recv file locally", False)
                     Dim intRecvFile As Int32 = FreeFile()
                     FileOpen(intRecvFile, strlocalpath, OpenMode.Input)
-                    Dim thecommand As Integer = 1
+                    Dim intlinenumber As Integer = 1
                     Dim strtheline As String = ""
                     Do
                         Try
@@ -915,7 +915,7 @@ nextstep:
                             strtheline = Replace(strtheline, "/r", "")
                             strtheline = Replace(strtheline, "^M", "")
                             LogMessage("The Line is:" & vbNewLine & strtheline, False)
-                            Select Case thecommand
+                            Select Case intlinenumber
                                 Case 1
                                     strphoneline = strtheline
                                 Case 2
@@ -927,7 +927,7 @@ nextstep:
                         Catch error1 As Exception
                             LogMessage("Got error reading the recv file locally:  " & error1.Message, False)
                         End Try
-                        thecommand = thecommand + 1
+                        intlinenumber = intlinenumber + 1
                     Loop Until EOF(intRecvFile) = True
                     FileClose(intRecvFile)
                     LogMessage("Deleting local files", False)
@@ -1556,7 +1556,7 @@ nextstep:
     Private Sub ProcessOutgoingConfirmation(ByVal StrTheSentFaxDoc As String, dtSendDateTime As DateTime, ByVal StrSentFaxJobID As String)
         Dim StrLocalSendDateTime As String = Format(dtSendDateTime, "yyyy-MM-dd HH:mm:ss")
         Dim StrLocalCompletionDatetime As String = Format(dtSendDateTime, "yyyy-MM-dd HH:mm:ss")
-        Dim billingsubcode As String = ""
+        Dim strresponsiblelawyer As String = ""
         Dim sendclientid As Long = -1
         Dim sendcaseid As Long = -1
         If BolTest Then
@@ -1593,9 +1593,9 @@ nextstep:
             Dim strdocpath As String = ""
             Dim strdescr As String = ""
             Dim strsenderfaxnum As String = ""
-            Dim strsenderaco As String = ""
+            Dim strsendercompany As String = ""
             Dim strrecipientnum As String = ""
-            Dim strrecipientno As String = ""
+            Dim strrecipientname As String = ""
             Dim strwinuserid As String = ""
             Try
                 cnMain.Open()
@@ -1604,12 +1604,12 @@ nextstep:
                     strdocpath = rdroutput.GetString(0) & ""
                     strdescr = rdroutput.GetString(1) & ""
                     strsenderfaxnum = rdroutput.GetString(2) & ""
-                    strsenderaco = rdroutput.GetString(3) & ""
+                    strsendercompany = rdroutput.GetString(3) & ""
                     strrecipientnum = rdroutput.GetString(4) & ""
-                    strrecipientno = rdroutput.GetString(5) & ""
+                    strrecipientname = rdroutput.GetString(5) & ""
                     sendclientid = rdroutput.GetInt64(6)
                     sendcaseid = rdroutput.GetInt64(7)
-                    billingsubcode = rdroutput.GetString(8) & ""
+                    strresponsiblelawyer = rdroutput.GetString(8) & ""
                     strwinuserid = rdroutput.GetString(9) & ""
                 End If
                 rdroutput.Close()
@@ -1625,7 +1625,7 @@ nextstep:
                 LogMessage("Number of pages = " & pagecount & "", False)
             End If
             'add banner text on pdf+pages
-            Dim banner_text As String = Format(dtSendDateTime, "MMM dd,yyyy HH:mm:ss tt") & " FROM: " & strsenderfaxnum & " " & strsenderaco & " TO: " & strrecipientnum & " " & strrecipientno
+            Dim banner_text As String = Format(dtSendDateTime, "MMM dd,yyyy HH:mm:ss tt") & " FROM: " & strsenderfaxnum & " " & strsendercompany & " TO: " & strrecipientnum & " " & strrecipientname
             If BolTest Then
                 LogMessage("Banner Text = " & banner_text & "", False)
             End If
@@ -1650,27 +1650,27 @@ nextstep:
             PubStr_TransactionDescription = ""
             PubStr_SelectedTransactionType = ""
             PubStr_SelectedBillingcode = ""
-            Dim StrSendSelectedBillingCode As String = ""
+            Dim StrSendSubBillingCode As String = ""
             PubStr_Rate = "0.00"
             Dim StrTransactionAmount As String = "0.00"
             Dim IntBillEntryIsBillable As Integer = 1
             Dim StrBillEntryBillableReason As String = ""
-            billingsubcode = MatterResponsibleLawyer(sendcaseid)
-            StrSendSelectedBillingCode = MatterSubBillingCode(sendcaseid)
+            strresponsiblelawyer = MatterResponsibleLawyer(sendcaseid)
+            StrSendSubBillingCode = MatterSubBillingCode(sendcaseid)
             Dim StrSendingFileNumber As String = MatterFilenumber(sendcaseid)
             'Post transaction/billing information of sent fax - first find if a fax transaction type exists and if so then fill the variables with it else tell the user
             If sendcaseid <> 0 Then 'Only do this if its a matter otherwise ignore this code.
-                If FaxTransactionTypeExists(StrSendSelectedBillingCode) Then
+                If FaxTransactionTypeExists(StrSendSubBillingCode) Then
                     If BolTest Then
                         LogMessage("FaxTransactionTypeExists", False)
                     End If
-                    LoadAutoPostTransactionDetails(9, StrSendSelectedBillingCode)
+                    LoadAutoPostTransactionDetails(9, StrSendSubBillingCode)
                     If BolTest Then
                         LogMessage("LoadAutoPostTransactionDetails", False)
                     End If
                     StrTransactionAmount = Val(PubStr_Rate) * Convert.ToDouble(pagecount)
                     LogMessage("About to PostNewTransaction - " & PubStr_TransactionDescription & "," & PubStr_Rate & "," & PubStr_SelectedTransactionType & ",'" & PubStr_SelectedBillingcode & "'", False)
-                    PostNewTransaction(StrSendingFileNumber, StrLocalCompletionDatetime, StrLocalSendDateTime, billingsubcode, sendclientid, sendcaseid, PubStr_TransactionDescription, PubStr_SelectedTransactionType, PubStr_SelectedBillingcode, StrSendSelectedBillingCode, PubStr_Rate, pagecount, StrTransactionAmount, IntBillEntryIsBillable, StrBillEntryBillableReason, strwinuserid, "")
+                    PostNewTransaction(StrSendingFileNumber, StrLocalCompletionDatetime, StrLocalSendDateTime, strresponsiblelawyer, sendclientid, sendcaseid, PubStr_TransactionDescription, PubStr_SelectedTransactionType, PubStr_SelectedBillingcode, StrSendSubBillingCode, PubStr_Rate, pagecount, StrTransactionAmount, IntBillEntryIsBillable, StrBillEntryBillableReason, strwinuserid, "")
                     If BolTest Then
                         LogMessage("After PostNewTransaction", False)
                     End If
@@ -1920,17 +1920,17 @@ nextstep:
     Private Sub bgwprocesshylafaxcommands_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles bgwprocesshylafaxcommands.DoWork
         Dim HylafaxCommandQueueID As Integer = -1
         Dim strFaxCommand As String = ""
-        Dim strhYLAFAXCOMMANDSQLquery As String = "select id,faxcommand from hylafaxcommandqueue order by id"
+        Dim strHylafaxCommandQuery As String = "select id,faxcommand from hylafaxcommandqueue order by id"
         Dim cnMain As New MySqlConnection(MySQLMasterConnectionString)
-        Dim cmdhYLAFAXCOMMANDSQLquery As New MySqlCommand(strhYLAFAXCOMMANDSQLquery, cnMain)
+        Dim cmdHylafaxCommandQuery As New MySqlCommand(strHylafaxCommandQuery, cnMain)
         Try
             cnMain.Open()
-            Dim RdrHYLAFAXCOMMANDSQLquery As MySqlDataReader
-            RdrHYLAFAXCOMMANDSQLquery = cmdhYLAFAXCOMMANDSQLquery.ExecuteReader
-            Do While RdrHYLAFAXCOMMANDSQLquery.Read
-                HylafaxCommandQueueID = RdrHYLAFAXCOMMANDSQLquery.GetInt32(0)
+            Dim RdrHylafaxCommandQuery As MySqlDataReader
+            RdrHylafaxCommandQuery = cmdHylafaxCommandQuery.ExecuteReader
+            Do While RdrHylafaxCommandQuery.Read
+                HylafaxCommandQueueID = RdrHylafaxCommandQuery.GetInt32(0)
                 strFaxCommand = System.Windows.Forms.Application.StartupPath & "\" & Path.GetRandomFileName & ".cmd"
-                System.IO.File.AppendAllText(strFaxCommand, RdrHYLAFAXCOMMANDSQLquery.GetString(1))
+                System.IO.File.AppendAllText(strFaxCommand, RdrHylafaxCommandQuery.GetString(1))
                 FTPFile(strFaxCommand, "synergyfaxq", "")
                 Try
                     File.Delete(strFaxCommand)
@@ -1939,7 +1939,7 @@ nextstep:
                 End Try
                 DeleteFaxCommand(HylafaxCommandQueueID)
             Loop
-            RdrHYLAFAXCOMMANDSQLquery.Close()
+            RdrHylafaxCommandQuery.Close()
             cnMain.Close()
         Catch myerror As MySqlException
 
@@ -1948,14 +1948,14 @@ nextstep:
     Private Sub UpdatePortSettings()
         Dim strHylafaxDeviceIdentifier As String = ""
         Dim strportconfig As String = GetPortConfiguration()
-        Dim strHYLAFAXCOMMANDSQLquery As String = "select port1,port2,port3,port4,port5,port6,port7,port8,port1priority,port2priority,port3priority,port4priority,port5priority,port6priority,port7priority,port8priority,senderid from hylafaxoutgoingports where uploaded=0"
+        Dim strOutgoingPortsQuery As String = "select port1,port2,port3,port4,port5,port6,port7,port8,port1priority,port2priority,port3priority,port4priority,port5priority,port6priority,port7priority,port8priority,senderid from hylafaxoutgoingports where uploaded=0"
         Dim cnMain As New MySqlConnection(MySQLMasterConnectionString)
-        Dim cmdhYLAFAXCOMMANDSQLquery As New MySqlCommand(strHYLAFAXCOMMANDSQLquery, cnMain)
+        Dim cmdOutgoingPortsQuery As New MySqlCommand(strOutgoingPortsQuery, cnMain)
         Try
             cnMain.Open()
-            Dim RdrHYLAFAXCOMMANDSQLquery As MySqlDataReader
-            RdrHYLAFAXCOMMANDSQLquery = cmdhYLAFAXCOMMANDSQLquery.ExecuteReader
-            If RdrHYLAFAXCOMMANDSQLquery.Read Then
+            Dim RdrOutgoingPortsQuery As MySqlDataReader
+            RdrOutgoingPortsQuery = cmdOutgoingPortsQuery.ExecuteReader
+            If RdrOutgoingPortsQuery.Read Then
                 Dim strTempFile As String = System.Windows.Forms.Application.StartupPath & "\" & Path.GetRandomFileName & ".cmd"
                 Dim port1state As String = "B"
                 Dim port2state As String = "B"
@@ -1966,39 +1966,39 @@ nextstep:
                 Dim port7state As String = "B"
                 Dim port8state As String = "B"
 
-                If RdrHYLAFAXCOMMANDSQLquery.GetBoolean(0) Then
+                If RdrOutgoingPortsQuery.GetBoolean(0) Then
                     port1state = "R"
                 End If
-                If RdrHYLAFAXCOMMANDSQLquery.GetBoolean(1) Then
+                If RdrOutgoingPortsQuery.GetBoolean(1) Then
                     port2state = "R"
                 End If
-                If RdrHYLAFAXCOMMANDSQLquery.GetBoolean(2) Then
+                If RdrOutgoingPortsQuery.GetBoolean(2) Then
                     port3state = "R"
                 End If
-                If RdrHYLAFAXCOMMANDSQLquery.GetBoolean(3) Then
+                If RdrOutgoingPortsQuery.GetBoolean(3) Then
                     port4state = "R"
                 End If
-                If RdrHYLAFAXCOMMANDSQLquery.GetBoolean(4) Then
+                If RdrOutgoingPortsQuery.GetBoolean(4) Then
                     port5state = "R"
                 End If
-                If RdrHYLAFAXCOMMANDSQLquery.GetBoolean(5) Then
+                If RdrOutgoingPortsQuery.GetBoolean(5) Then
                     port6state = "R"
                 End If
-                If RdrHYLAFAXCOMMANDSQLquery.GetBoolean(6) Then
+                If RdrOutgoingPortsQuery.GetBoolean(6) Then
                     port7state = "R"
                 End If
-                If RdrHYLAFAXCOMMANDSQLquery.GetBoolean(7) Then
+                If RdrOutgoingPortsQuery.GetBoolean(7) Then
                     port8state = "R"
                 End If
-                Dim port1priority As String = RdrHYLAFAXCOMMANDSQLquery.GetInt32(8).ToString
-                Dim port2priority As String = RdrHYLAFAXCOMMANDSQLquery.GetInt32(9).ToString
-                Dim port3priority As String = RdrHYLAFAXCOMMANDSQLquery.GetInt32(10).ToString
-                Dim port4priority As String = RdrHYLAFAXCOMMANDSQLquery.GetInt32(11).ToString
-                Dim port5priority As String = RdrHYLAFAXCOMMANDSQLquery.GetInt32(12).ToString
-                Dim port6priority As String = RdrHYLAFAXCOMMANDSQLquery.GetInt32(13).ToString
-                Dim port7priority As String = RdrHYLAFAXCOMMANDSQLquery.GetInt32(14).ToString
-                Dim port8priority As String = RdrHYLAFAXCOMMANDSQLquery.GetInt32(15).ToString
-                strHylafaxDeviceIdentifier = RdrHYLAFAXCOMMANDSQLquery.GetString(16) & ""
+                Dim port1priority As String = RdrOutgoingPortsQuery.GetInt32(8).ToString
+                Dim port2priority As String = RdrOutgoingPortsQuery.GetInt32(9).ToString
+                Dim port3priority As String = RdrOutgoingPortsQuery.GetInt32(10).ToString
+                Dim port4priority As String = RdrOutgoingPortsQuery.GetInt32(11).ToString
+                Dim port5priority As String = RdrOutgoingPortsQuery.GetInt32(12).ToString
+                Dim port6priority As String = RdrOutgoingPortsQuery.GetInt32(13).ToString
+                Dim port7priority As String = RdrOutgoingPortsQuery.GetInt32(14).ToString
+                Dim port8priority As String = RdrOutgoingPortsQuery.GetInt32(15).ToString
+                strHylafaxDeviceIdentifier = RdrOutgoingPortsQuery.GetString(16) & ""
                 Dim strfaxcommand As String = ""
                 Select Case strportconfig
                     Case "1 Port"
@@ -2150,7 +2150,7 @@ nextstep:
                 End Try
                 SetPortSettingsUploaded(1)
             End If
-            RdrHYLAFAXCOMMANDSQLquery.Close()
+            RdrOutgoingPortsQuery.Close()
             cnMain.Close()
         Catch myerror As MySqlException
 
